@@ -153,7 +153,7 @@ Public Class clsReserveMySQL
         If checkInQueue = False Then
             strSQL = "Select sps.StaffID, rss.TimeSlot " & _
                                       "From SpaProductStaff sps, Staffs s LEFT OUTER JOIN ReserveStaffTimeSlot rss " & _
-                                      " ON rss.StaffID = sps.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
+                                      " ON rss.StaffID = s.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
                                       " Where sps.ProductID = " & productID & _
                                       " AND sps.StaffID = s.StaffID AND s.Deleted = 0 AND  s.Activated = 1 " & _
                                       strSelStaffWhere & _
@@ -162,7 +162,7 @@ Public Class clsReserveMySQL
         Else
             strSQL = "Select sps.StaffID, rss.TimeSlot " & _
                                       "From SpaProductStaff sps, StaffQueue sq LEFT OUTER JOIN ReserveStaffTimeSlot rss " & _
-                                      " ON rss.StaffID = sps.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
+                                      " ON rss.StaffID = sq.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
                                       " Where sps.ProductID = " & productID & _
                                       " AND sps.StaffID = sq.StaffID AND " & _
                                       " sq.WorkingDate = " & FormatDate(reserveDate) & _
@@ -195,14 +195,14 @@ Public Class clsReserveMySQL
         If checkInQueue = False Then
             strSQL = "Select sps.StaffID, s.StaffCode, s.StaffFirstName, s.StaffLastName, rss.TimeSlot " & _
                                       "From SpaProductStaff sps, Staffs s LEFT OUTER JOIN ReserveStaffTimeSlot rss " & _
-                                      " ON rss.StaffID = sps.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
+                                      " ON rss.StaffID = s.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
                                       " Where sps.ProductID = " & productID & _
                                       " AND sps.StaffID = s.StaffID AND s.Deleted = 0 AND  s.Activated = 1 " & _
                                       "Order by s.StaffCode, s.StaffFirstName "
         Else
             strSQL = "Select sps.StaffID, s.StaffCode, s.StaffFirstName, s.StaffLastName, rss.TimeSlot " & _
                                       "From SpaProductStaff sps, Staffs s, StaffQueue sq LEFT OUTER JOIN ReserveStaffTimeSlot rss " & _
-                                      " ON rss.StaffID = sps.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
+                                      " ON rss.StaffID = sq.StaffID AND rss.ReserveDate = " & FormatDate(reserveDate) & _
                                       " Where sps.ProductID = " & productID & _
                                       " AND sps.StaffID = sq.StaffID AND " & _
                                       " sq.WorkingDate = " & FormatDate(reserveDate) & _
