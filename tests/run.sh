@@ -5,7 +5,8 @@ set -e
 cd "$(dirname "$0")/.."
 bash host/start.sh
 dotnet build tests/Tests.vbproj -nologo -v q
-runner=$(ls -d ~/.nuget/packages/nunit.consolerunner/*/tools/nunit3-console.exe | tail -n 1)
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+runner=$(ls -d "$packages"/nunit.consolerunner/*/tools/nunit3-console.exe | tail -n 1)
 set +e
 mono "$runner" tests/bin/Debug/net48/Tests.dll --inprocess --noresult | tee /tmp/promisereserve-tests.log
 status=${PIPESTATUS[0]}
