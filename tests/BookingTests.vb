@@ -74,9 +74,7 @@ Public Class BookingTests
 
     <Test>
     Public Sub MemberBookingStoresTheMember()
-        Dim page As New PageClient()
-        page.Change("optMember", "MemberType=optMember")
-        page.Search("txtMemberCode=M0001")
+        Dim page As PageClient = PageClient.SearchedAsMember("M0001")
         page.Click("cmdSubmitReservation")
         Assert.That(page.Text("lblSearchResult"), Does.StartWith("สมาชิกรหัส M0001 คุณวิไล").And.EndWith(thisMonth & "0001"))
         Assert.That(Db.Scalar("SELECT CONCAT(d.ReserveMemberID, d.ReserveFirstName, s.MemberID) FROM ReserveDetail d, SlotDetailFront s"), [Is].EqualTo("1วิไล1"))

@@ -43,12 +43,22 @@ Public Class PageClient
         Return page
     End Function
 
+    ''' <summary>
+    ''' Ticks member and searches with the member code.
+    ''' </summary>
+    Public Shared Function SearchedAsMember(ByVal code As String) As PageClient
+        Dim page As New PageClient()
+        page.Change("optMember", "MemberType=optMember")
+        page.Search("txtMemberCode=" & code)
+        Return page
+    End Function
+
     Public Sub PickDate(ByVal day As Date)
-        Html = Send(FormBody("cldReserveDate", (day.Date - New Date(2000, 1, 1)).Days.ToString(), Nothing, New String() {}))
+        Submit("cldReserveDate", Nothing, New String() {}, (day.Date - New Date(2000, 1, 1)).Days.ToString())
     End Sub
 
-    Private Sub Submit(ByVal target As String, ByVal button As String, ByVal changes() As String)
-        Html = Send(FormBody(target, "", button, changes))
+    Private Sub Submit(ByVal target As String, ByVal button As String, ByVal changes() As String, Optional ByVal argument As String = "")
+        Html = Send(FormBody(target, argument, button, changes))
     End Sub
 
     Private Function FormBody(ByVal target As String, ByVal argument As String, ByVal button As String, ByVal changes() As String) As String

@@ -25,13 +25,6 @@ Public Class SearchTests
         Assert.That(page.Shows("cmdSubmitReservation"), [Is].True, Result(page))
     End Sub
 
-    Private Shared Function Member(ByVal code As String) As PageClient
-        Dim page As New PageClient()
-        page.Change("optMember", "MemberType=optMember")
-        page.Search("txtMemberCode=" & code)
-        Return page
-    End Function
-
     <Test>
     Public Sub SearchWithEnoughRoomsAndStaffShowsTheSummary()
         Dim page As PageClient = PageClient.Searched("txtNoCustomer=2")
@@ -52,11 +45,11 @@ Public Class SearchTests
     Public Sub FormChecksRefuseBadEntriesAndFillAValidMember()
         Db.Exec("INSERT INTO Members (MemberID, MemberCode, MemberFirstName, Activated, MemberExpiration) VALUES (2, 'M0002', 'ปิด', 0, NULL), (3, 'M0003', 'เก่า', 1, CURDATE() - INTERVAL 1 DAY)")
         Refused(PageClient.Searched("txtCustomerFirstName="), "กรุณาใส่ชื่อ นามสกุลของผู้จองด้วย")
-        Refused(Member(""), "สำหรับสมาชิก กรุณาใส่รหัสสมาชิกก่อน")
-        Refused(Member("X999"), "ไม่พบรหัสสมาชิก X999 ในระบบ")
-        Refused(Member("M0002"), "สถานะสมาชิกท่านนี้ไม่ได้อยู่ในสถานะทีใช้ได้")
-        Refused(Member("M0003"), "สมาชิกท่านหมดอายุการเป็นสมาชิก")
-        Dim valid As PageClient = Member("M0001")
+        Refused(PageClient.SearchedAsMember(""), "สำหรับสมาชิก กรุณาใส่รหัสสมาชิกก่อน")
+        Refused(PageClient.SearchedAsMember("X999"), "ไม่พบรหัสสมาชิก X999 ในระบบ")
+        Refused(PageClient.SearchedAsMember("M0002"), "สถานะสมาชิกท่านนี้ไม่ได้อยู่ในสถานะทีใช้ได้")
+        Refused(PageClient.SearchedAsMember("M0003"), "สมาชิกท่านหมดอายุการเป็นสมาชิก")
+        Dim valid As PageClient = PageClient.SearchedAsMember("M0001")
         Assert.That(Result(valid), Does.Contain("สมาชิกรหัส M0001 คุณวิไล  ศรีสุข"))
         valid.Click("cmdFromSearchResultToMain")
         Assert.That(valid.Text("txtCustomerFirstName") & " " & valid.Text("txtCustomerLastName"), [Is].EqualTo("วิไล ศรีสุข"))
