@@ -9,10 +9,11 @@ Module ConvertHexToBinary
         Dim bAvailable As Boolean = True
         Dim isOccupied As Boolean
         ' "/" gives a Double that is rounded into the Integer, halves to even. With 6 ranges of 10
-        ' minutes, 9:30 gives 54 + 3 = 57, and 60 minutes stops before 63.
+        ' minutes, 9:30 gives 54 + 3 = 57, and 60 minutes stops before 63. A partial last range
+        ' counts whole, so 45 minutes stops before 62.
         timeSlot = reserveHour * rangePerHour + reserveMinute / noMinutePerRange
         ' Positions past the last range of the day wrap round to its start through Mod.
-        lastTimePosition = timeSlot + (durationTime / noMinutePerRange)
+        lastTimePosition = timeSlot + Math.Ceiling(durationTime / noMinutePerRange)
         'Number of time range perDay * 6 range per hour
         eachBit = 24 * rangePerHour
         isOccupied = False
@@ -38,7 +39,7 @@ Module ConvertHexToBinary
     Public Function SetOccupiedTimeSlot(ByVal bitSlot As BitArray, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal durationTime As Integer, ByVal rangePerHour As Integer, ByVal noMinutePerRange As Integer) As BitArray
         Dim timeSlot, eachBit, lastTimePosition, timePosition As Integer
         timeSlot = reserveHour * rangePerHour + reserveMinute / noMinutePerRange
-        lastTimePosition = timeSlot + (durationTime / noMinutePerRange)
+        lastTimePosition = timeSlot + Math.Ceiling(durationTime / noMinutePerRange)
         'Number of time range perDay * 6 range per hour
         eachBit = 24 * rangePerHour
         'Check on each time range inside our reserve
@@ -121,8 +122,8 @@ Module ConvertHexToBinary
 
     End Function
     Public Function GetNoOfBitInBitArray(ByVal durationTime As Integer, ByVal noMinutePerRange As Integer) As Integer
-        ' Rounded like the start position, so 25 minutes at 10 per range gives 2.
-        Return durationTime / noMinutePerRange
+        ' A partial last range counts whole, so 25 minutes at 10 per range gives 3.
+        Return Math.Ceiling(durationTime / noMinutePerRange)
 
     End Function
 

@@ -521,6 +521,7 @@ Public Class ReservepRoMiSe
 
         errorFound = False
         If optNonMember.Checked = True Then
+            lblMemberID.Text = "0"
             If Trim(txtCustomerFirstName.Text) = "" Then
                 errorDescription = "กรุณาใส่ชื่อ นามสกุลของผู้จองด้วย<br>"
                 errorFound = True
@@ -676,7 +677,7 @@ Public Class ReservepRoMiSe
     ''' the sub room had no slot row for the date, so the row will be inserted. HasTimeSlot 1 means
     ''' the row will be updated. At most noOfCustomer rows are returned.
     ''' </summary>
-    Private Function RetrieveAvailableSubRoom(ByVal productID As Integer, ByVal durationTime As Integer, ByVal reserveDate As Date, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal noOfCustomer As Integer) As DataTable
+    Private Function RetrieveAvailableSubRoom(ByVal productID As Integer, ByVal durationTime As Integer, ByVal reserveDate As Date, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal noOfCustomer As Integer, ByVal objTrans As OdbcTransaction) As DataTable
         Dim reserveSQL As New clsReserveMySQL
         Dim i As Integer
         Dim dt As DataTable
@@ -706,7 +707,7 @@ Public Class ReservepRoMiSe
         Else
             selectedRoom = ""
         End If
-        dt = reserveSQL.GetSubRoomTimeSlot(reserveCnn, productID, reserveDate, selectedRoom)
+        dt = reserveSQL.GetSubRoomTimeSlot(reserveCnn, productID, reserveDate, selectedRoom, objTrans)
         For i = 0 To dt.Rows.Count - 1
             If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
                 ' A sub room with no stored slot starts from the bitmap for "0", then gets the
@@ -745,7 +746,7 @@ Public Class ReservepRoMiSe
     ''' Staff counterpart of RetrieveAvailableSubRoom. It returns StaffID, HasTimeSlot and
     ''' NewTimeSlot in the same way.
     ''' </summary>
-    Private Function RetrieveAvailableStaff(ByVal shopID As Integer, ByVal productID As Integer, ByVal durationTime As Integer, ByVal reserveDate As Date, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal noOfCustomer As Integer) As DataTable
+    Private Function RetrieveAvailableStaff(ByVal shopID As Integer, ByVal productID As Integer, ByVal durationTime As Integer, ByVal reserveDate As Date, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal noOfCustomer As Integer, ByVal objTrans As OdbcTransaction) As DataTable
         Dim reserveSQL As New clsReserveMySQL
         Dim i As Integer
         Dim dt As DataTable
@@ -759,7 +760,7 @@ Public Class ReservepRoMiSe
         dt2.Columns.Add("StaffID")
         dt2.Columns.Add("HasTimeSlot")
         dt2.Columns.Add("NewTimeSlot")
-        useQueue = reserveSQL.HasToCheckStaffInQueue(reserveCnn, shopID)
+        useQueue = reserveSQL.HasToCheckStaffInQueue(reserveCnn, shopID, objTrans)
 
         If allowSelectStaff = True Then
             selectedStaff = ""
@@ -775,7 +776,7 @@ Public Class ReservepRoMiSe
             selectedStaff = ""
         End If
 
-        dt = reserveSQL.GetStaffTimeSlot(reserveCnn, productID, reserveDate, useQueue, selectedStaff)
+        dt = reserveSQL.GetStaffTimeSlot(reserveCnn, productID, reserveDate, useQueue, selectedStaff, objTrans)
         For i = 0 To dt.Rows.Count - 1
             If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
                 occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray("0", MinuteRangeInHour)
@@ -873,19 +874,24 @@ Public Class ReservepRoMiSe
         ' HasServiceCharge for every order below, so it must not be empty.
         dt = reserveSQL.GetProductDetail(reserveCnn, productID)
 
-        availableSubRoom = RetrieveAvailableSubRoom(productID, durationTime, reserveDate, reserveHour, reserveMinute, noOfCustomer)
+        ' One Serializable transaction covers these checks, the reservation, all time slots,
+        ' transactions, orders, links and the reference, so they commit or roll back together.
+        newTrans = reserveCnn.BeginTransaction(IsolationLevel.Serializable)
+        availableSubRoom = RetrieveAvailableSubRoom(productID, durationTime, reserveDate, reserveHour, reserveMinute, noOfCustomer, newTrans)
         ' These count checks also guard the loop below, which reads row i of both tables for i up
         ' to noOfCustomer - 1.
         If availableSubRoom.Rows.Count < noOfCustomer Then
             Dim errorString As String
             errorString = "มีห้องว่างในช่วงเวลาที่เลือก " & CStr(availableSubRoom.Rows.Count) & " ห้องซึ่งไม่พอกับจำนวนลูกค้า " & CStr(noOfCustomer) & " คน<br>"
+            newTrans.Rollback()
             DisplayErrorString(errorString)
             Exit Sub
         End If
-        availableStaff = RetrieveAvailableStaff(shopID, productID, durationTime, reserveDate, reserveHour, reserveMinute, noOfCustomer)
+        availableStaff = RetrieveAvailableStaff(shopID, productID, durationTime, reserveDate, reserveHour, reserveMinute, noOfCustomer, newTrans)
         If availableStaff.Rows.Count < noOfCustomer Then
             Dim errorString As String
             errorString = "มีพนักงานที่ว่างในช่วงเวลาที่เลือก " & CStr(availableStaff.Rows.Count) & " คนซึ่งไม่พอกับจำนวนลูกค้า " & CStr(noOfCustomer) & " คน<br>"
+            newTrans.Rollback()
             DisplayErrorString(errorString)
             Exit Sub
         End If
@@ -897,9 +903,6 @@ Public Class ReservepRoMiSe
         startTimeSlot = ConvertHexToBinary.GetTimePositionInBitArray(reserveHour, reserveMinute, MinuteRangeInHour, NumberMinutePerRange)
         endTimeSlot = startTimeSlot + ConvertHexToBinary.GetNoOfBitInBitArray(durationTime, NumberMinutePerRange)
 
-        ' One Serializable transaction covers the reservation, all time slots, transactions,
-        ' orders, links and the reference, so they commit or roll back together.
-        newTrans = reserveCnn.BeginTransaction(IsolationLevel.Serializable)
         Try
             reservationLinkID = reserveSQL.InsertReservationDetail(reserveCnn, newTrans, newDate, Trim(txtCustomerFirstName.Text), Trim(txtCustomerLastName.Text), memberID, noPerson, noOfCustomer, Trim(txtReserveNote.Text), "")
             ' Customer i gets staff row i and sub room row i, so each customer is paired with one
@@ -942,6 +945,8 @@ Public Class ReservepRoMiSe
             newTrans.Commit()
         Catch ex As Exception
             newTrans.Rollback()
+            DisplayErrorString("บันทึกการจองไม่สำเร็จ กรุณาลองใหม่อีกครั้ง<br>")
+            Exit Sub
         End Try
 
         DisplayReservationResult(DisplayFrom.FromConfirmReservation, referenceNumber)
@@ -1048,9 +1053,9 @@ Public Class ReservepRoMiSe
             If noRoomSelected <> noCustomer Then
                 errorFound = True
                 If noRoomSelected < noCustomer Then
-                    errorDescription = "จำนวนห้องที่เลือกน้อยกว่าจำนวนลูกค้า " & CStr(noCustomer) & " คน<br>"
+                    errorDescription = errorDescription & "จำนวนห้องที่เลือกน้อยกว่าจำนวนลูกค้า " & CStr(noCustomer) & " คน<br>"
                 Else
-                    errorDescription = "จำนวนห้องที่เลือกมากกว่าจำนวนลูกค้า " & CStr(noCustomer) & " คน<br>"
+                    errorDescription = errorDescription & "จำนวนห้องที่เลือกมากกว่าจำนวนลูกค้า " & CStr(noCustomer) & " คน<br>"
                 End If
             End If
         End If

@@ -117,7 +117,7 @@ Public Class clsReserveMySQL
         End If
     End Function
 
-    Public Function GetSubRoomTimeSlot(ByVal objCnn As OdbcConnection, ByVal productID As Integer, ByVal reserveDate As Date, ByVal strSelSubRoomID As String) As DataTable
+    Public Function GetSubRoomTimeSlot(ByVal objCnn As OdbcConnection, ByVal productID As Integer, ByVal reserveDate As Date, ByVal strSelSubRoomID As String, Optional ByVal objTrans As OdbcTransaction = Nothing) As DataTable
         Dim strSelSubRoomWhere As String
         ' An empty string means no filter, so every sub-room linked to the product is returned.
         If strSelSubRoomID = "" Then
@@ -136,10 +136,10 @@ Public Class clsReserveMySQL
                                                           strSelSubRoomWhere & _
                                                           " Order by rsr.TimeSlot, spr.RoomID, sr.SubRoomID "
 
-        Return DBUtil.List(strSQL, objCnn)
+        Return DBUtil.List(strSQL, objCnn, objTrans)
     End Function
 
-    Public Function GetStaffTimeSlot(ByVal objCnn As OdbcConnection, ByVal productID As Integer, ByVal reserveDate As Date, ByVal checkInQueue As Boolean, ByVal strSelStaffID As String) As DataTable
+    Public Function GetStaffTimeSlot(ByVal objCnn As OdbcConnection, ByVal productID As Integer, ByVal reserveDate As Date, ByVal checkInQueue As Boolean, ByVal strSelStaffID As String, Optional ByVal objTrans As OdbcTransaction = Nothing) As DataTable
         Dim strSelStaffWhere As String
         If strSelStaffID = "" Then
             strSelStaffWhere = " "
@@ -171,7 +171,7 @@ Public Class clsReserveMySQL
 
         End If
 
-        Return DBUtil.List(strSQL, objCnn)
+        Return DBUtil.List(strSQL, objCnn, objTrans)
     End Function
 
     ''' <summary>
@@ -235,9 +235,9 @@ Public Class clsReserveMySQL
     ''' Any nonzero OrderSpaStaffByQueue value means staff must be checked in the queue. An unknown
     ''' shopID gives no row, and Rows(0) then throws.
     ''' </summary>
-    Public Function HasToCheckStaffInQueue(ByVal objCnn As OdbcConnection, ByVal shopID As Integer) As Boolean
+    Public Function HasToCheckStaffInQueue(ByVal objCnn As OdbcConnection, ByVal shopID As Integer, Optional ByVal objTrans As OdbcTransaction = Nothing) As Boolean
         Dim strSQL As String = "Select OrderSpaStaffByQueue From ProductLevel Where ProductLevelID = " & shopID
-        Dim dataTbl As DataTable = DBUtil.List(strSQL, objCnn)
+        Dim dataTbl As DataTable = DBUtil.List(strSQL, objCnn, objTrans)
         If dataTbl.Rows(0)("OrderSpaStaffByQueue") = 0 Then
             Return False
         Else
@@ -315,7 +315,7 @@ Public Class clsReserveMySQL
             nextIndex = 0
             startI = dataTbl1.Rows(nextIndex)("SlotNumber")
         Else
-            startI = 0
+            startI = -1
         End If
 
         ' Merge walk over the sorted existing slot numbers: startI holds the next existing slot.
@@ -384,10 +384,10 @@ Public Class clsReserveMySQL
         '3: Holding
         ExecuteParamSQL(strSQL, objCnn, objTrans, reserveFirstName, reserveLastName, reserveNote, reservePhone)
 
-        ' The new row's ID is taken as the largest ReserveID visible to this transaction, so the
-        ' insert above must run on the same connection and transaction.
+        ' The new row's ID is the last one that this connection generated, so the insert above
+        ' must run on the same connection.
         Dim dataTbl As DataTable
-        strSQL = "Select Max(ReserveID) as ReserveID From ReserveDetail "
+        strSQL = "Select LAST_INSERT_ID() as ReserveID "
         dataTbl = DBUtil.List(strSQL, objCnn, objTrans)
         Return dataTbl.Rows(0)("ReserveID")
     End Function

@@ -64,6 +64,33 @@ Public Class BookingTests
     End Sub
 
     <Test>
+    Public Sub ConfirmThatTheDatabaseRejectsShowsAnErrorAndNoReference()
+        ' The note is longer than ReserveDetail.ReserveNote takes.
+        Dim page As PageClient = PageClient.Searched("txtReserveNote=" & New String("ก"c, 300))
+        page.Click("cmdSubmitReservation")
+        Assert.That(page.Text("lblSearchResult"), Does.Contain("บันทึกการจองไม่สำเร็จ").And.Not.Contain("เลขที่อ้างอิง"))
+        Assert.That(page.Shows("cmdFromSearchResultToMain") AndAlso Not page.Shows("cmdSubmitReservation"), [Is].True)
+        Assert.That(NothingWritten(), [Is].EqualTo("0"))
+    End Sub
+
+    <Test>
+    Public Sub ConfirmThatReadTheLastSubRoomFreeLosesItToOneMadeMeanwhile()
+        ' Staff 1 and sub room 1 are the only ones left; both already work at 08:00.
+        Db.Exec("UPDATE Staffs SET Activated = 0 WHERE StaffID > 1", "UPDATE SubRoom SET Deleted = 1 WHERE SubRoomID > 1",
+                "INSERT INTO ReserveStaffTimeSlot VALUES (1, CURDATE(), '00000000F000000000000000')",
+                "INSERT INTO ReserveSubRoomTimeSlot VALUES (1, 1, CURDATE(), '00000000F000000000000000')")
+        Dim slow As PageClient = PageClient.Searched("txtReserveNote=slow"), other As PageClient = PageClient.Searched()
+        Db.WithSlowReserveInserts("BEFORE", Sub()
+                                                Dim waiting As Task = Task.Run(Sub() slow.Click("cmdSubmitReservation"))
+                                                Thread.Sleep(500)
+                                                other.Click("cmdSubmitReservation")
+                                                waiting.Wait()
+                                            End Sub)
+        Assert.That(Db.Scalar("SELECT COUNT(*) FROM ReserveDetail"), [Is].EqualTo("1"))
+        Assert.That({slow, other}.Count(Function(p) p.Text("lblSearchResult").Contains("บันทึกการจองไม่สำเร็จ")), [Is].EqualTo(1))
+    End Sub
+
+    <Test>
     Public Sub ConfirmUsesTheChosenStaffAndRooms()
         Db.Exec("UPDATE Property SET ReserveAllowSelectStaff = 1, ReserveAllowSelectRoom = 1")
         Dim page As PageClient = PageClient.Searched("txtNoCustomer=2")
@@ -78,5 +105,14 @@ Public Class BookingTests
         page.Click("cmdSubmitReservation")
         Assert.That(page.Text("lblSearchResult"), Does.StartWith("สมาชิกรหัส M0001 คุณวิไล").And.EndWith(thisMonth & "0001"))
         Assert.That(Db.Scalar("SELECT CONCAT(d.ReserveMemberID, d.ReserveFirstName, s.MemberID) FROM ReserveDetail d, SlotDetailFront s"), [Is].EqualTo("1วิไล1"))
+
+        ' Back to the form, switched to non-member: the member found before is not kept.
+        page = PageClient.SearchedAsMember("M0001")
+        page.Click("cmdFromSearchResultToMain")
+        page.Change("optNonMember", "MemberType=optNonMember")
+        page.Search()
+        Assert.That(page.Text("lblSearchResult"), Does.StartWith("คุณสมชาย"))
+        page.Click("cmdSubmitReservation")
+        Assert.That(Db.Scalar("SELECT ReserveMemberID FROM ReserveDetail WHERE ReserveFirstName = 'สมชาย'"), [Is].EqualTo("0"))
     End Sub
 End Class

@@ -45,4 +45,17 @@ Public Module Db
             Return New POSMySQL.POSControl.CDBUtil().List(sql, cnn)
         End Using
     End Function
+
+    ''' <summary>
+    ''' Runs work while each ReserveDetail insert noted "slow" waits two seconds, BEFORE or AFTER
+    ''' (timing) its row is written, so that another terminal can book in between.
+    ''' </summary>
+    Public Sub WithSlowReserveInserts(ByVal timing As String, ByVal work As Action)
+        Exec("CREATE TRIGGER SlowReserveDetail " & timing & " INSERT ON ReserveDetail FOR EACH ROW SET @slept = IF(NEW.ReserveNote = 'slow', SLEEP(2), 0)")
+        Try
+            work()
+        Finally
+            Exec("DROP TRIGGER SlowReserveDetail")
+        End Try
+    End Sub
 End Module

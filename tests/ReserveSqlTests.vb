@@ -51,6 +51,23 @@ Public Class ReserveSqlTests
         Dim slots As DataTable = Db.Rows("SELECT SlotNumber, NoOrder FROM ReserveProductTimeSlot WHERE ProductID = 101 ORDER BY SlotNumber")
         Assert.That(slots.AsEnumerable().Select(Function(r) r(0) & ":" & r(1)), [Is].EqualTo({"4:2", "5:3", "6:3", "7:2"}))
         Assert.That(Db.Scalar("SELECT NoOrder FROM ReserveProductTimeSlot WHERE ProductID = 102"), [Is].EqualTo("7"))
+        ' A day with no rows yet, from slot 0 (midnight).
+        InTransaction(Function(cnn, trans) reserveSQL.InsertOrUpdateProductTimeSlot(cnn, trans, 101, "{ d '2026-03-03' }", 0, 2, 1))
+        Assert.That(Db.Scalar("SELECT GROUP_CONCAT(SlotNumber, ':', NoOrder ORDER BY SlotNumber) FROM ReserveProductTimeSlot WHERE ReserveDate = '2026-03-03'"), [Is].EqualTo("0:1,1:1"))
+    End Sub
+
+    <Test>
+    Public Sub ReservationIDIsTheRowThisInsertAdded()
+        ' Another terminal's booking is inserted and committed while this insert's trigger waits.
+        Db.WithSlowReserveInserts("AFTER", Sub()
+                                               Dim otherTerminal As Task = Task.Run(Sub()
+                                                                                        Thread.Sleep(500)
+                                                                                        Db.Exec("INSERT INTO ReserveDetail (ReserveDate) VALUES (CURDATE())")
+                                                                                    End Sub)
+                                               Dim reserveID As Integer = InTransaction(Function(cnn, trans) reserveSQL.InsertReservationDetail(cnn, trans, "CURDATE()", "สมชาย", "ใจดี", 0, 1, 1, "slow", ""))
+                                               otherTerminal.Wait()
+                                               Assert.That(CStr(reserveID), [Is].EqualTo(Db.Scalar("SELECT ReserveID FROM ReserveDetail WHERE ReserveNote = 'slow'")))
+                                           End Sub)
     End Sub
 
     Private Function StaffSlots(ByVal useQueue As Boolean, ByVal selected As String) As String()
@@ -69,5 +86,8 @@ Public Class ReserveSqlTests
         Assert.That(StaffSlots(True, ""), [Is].EqualTo({"3:-", "2:F"}))
         Assert.That(StaffSlots(False, "2"), [Is].EqualTo({"2:F"}))
         Assert.That(StaffSlots(True, "3, 1"), [Is].EqualTo({"3:-"}))
+        Using cnn As OdbcConnection = Db.Connect()
+            Assert.That(reserveSQL.GetStaffTimeSlotDetail(cnn, 101, New Date(2026, 3, 2), True).Rows.Count, [Is].EqualTo(2))
+        End Using
     End Sub
 End Class

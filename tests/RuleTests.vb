@@ -20,6 +20,8 @@ Public Class RuleTests
         Assert.That(Free(elevenToNoon, 10, 15, 60), [Is].False)
         Assert.That(Free(elevenToNoon, 10, 0, 60), [Is].True)
         Assert.That(Free(elevenToNoon, 12, 0, 60), [Is].True)
+        ' A partial last range counts: 50 minutes from 11:00 reach into 11:45.
+        Assert.That(Free("000000000001000000000000", 11, 0, 50), [Is].False)
     End Sub
 
     <Test>
@@ -34,6 +36,8 @@ Public Class RuleTests
     Public Sub MarkingSetsTheSpanAndKeepsWhatWasTaken()
         Assert.That(Mark("0", 11, 0, 60), [Is].EqualTo("00000000000F000000000000"))
         Assert.That(Mark("00000000F000000000000000", 11, 15, 30), [Is].EqualTo("00000000F006000000000000"))
+        Assert.That(Mark("0", 11, 0, 50), [Is].EqualTo("00000000000F000000000000"))
+        Assert.That(GetNoOfBitInBitArray(50, 15), [Is].EqualTo(4))
     End Sub
 
     <Test>
