@@ -4,9 +4,7 @@ Module ConvertHexToBinary
     ''' since a set bit means taken. A zero duration checks nothing and returns True.
     ''' </summary>
     Public Function CompareTimeSlotForAvailability(ByVal bitSlot As BitArray, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal durationTime As Integer, ByVal rangePerHour As Integer, ByVal noMinutePerRange As Integer) As Boolean
-        Dim eachBit, timePosition, lastTimePosition, timeSlot As Integer
-        ' Bits equal to this True value are the taken ranges.
-        Dim bAvailable As Boolean = True
+        Dim rangePerDay, timePosition, lastTimePosition, timeSlot As Integer
         Dim isOccupied As Boolean
         ' "/" gives a Double that is rounded into the Integer, halves to even. With 6 ranges of 10
         ' minutes, 9:30 gives 54 + 3 = 57, and 60 minutes stops before 63. A partial last range
@@ -15,12 +13,12 @@ Module ConvertHexToBinary
         ' Positions past the last range of the day wrap round to its start through Mod.
         lastTimePosition = timeSlot + Math.Ceiling(durationTime / noMinutePerRange)
         'Number of time range perDay * 6 range per hour
-        eachBit = 24 * rangePerHour
+        rangePerDay = 24 * rangePerHour
         isOccupied = False
         'Check on each time range inside our reserve
         For timePosition = timeSlot To lastTimePosition - 1
             'Point to the current time range
-            If bitSlot.Get(timePosition Mod eachBit) = bAvailable Then
+            If bitSlot.Get(timePosition Mod rangePerDay) = True Then
                 'The time range is already taken
                 isOccupied = True
                 Exit For
@@ -37,15 +35,15 @@ Module ConvertHexToBinary
     ''' changed too.
     ''' </summary>
     Public Function SetOccupiedTimeSlot(ByVal bitSlot As BitArray, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal durationTime As Integer, ByVal rangePerHour As Integer, ByVal noMinutePerRange As Integer) As BitArray
-        Dim timeSlot, eachBit, lastTimePosition, timePosition As Integer
+        Dim timeSlot, rangePerDay, lastTimePosition, timePosition As Integer
         timeSlot = reserveHour * rangePerHour + reserveMinute / noMinutePerRange
         lastTimePosition = timeSlot + Math.Ceiling(durationTime / noMinutePerRange)
         'Number of time range perDay * 6 range per hour
-        eachBit = 24 * rangePerHour
+        rangePerDay = 24 * rangePerHour
         'Check on each time range inside our reserve
         For timePosition = timeSlot To lastTimePosition - 1
             'Point to the current time range 
-            bitSlot.Set(timePosition Mod eachBit, True)
+            bitSlot.Set(timePosition Mod rangePerDay, True)
         Next
         Return bitSlot
 
@@ -116,9 +114,7 @@ Module ConvertHexToBinary
         Return sHex
     End Function
     Public Function GetTimePositionInBitArray(ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal rangePerHour As Integer, ByVal noMinutePerRange As Integer) As Integer
-        Dim timeSlot As Integer
-        timeSlot = reserveHour * rangePerHour + reserveMinute / noMinutePerRange
-        Return timeSlot
+        Return reserveHour * rangePerHour + reserveMinute / noMinutePerRange
 
     End Function
     Public Function GetNoOfBitInBitArray(ByVal durationTime As Integer, ByVal noMinutePerRange As Integer) As Integer
