@@ -220,7 +220,7 @@ Public Class ReservepRoMiSe
         txtCustomerLastName.Text = ""
         txtCustomerFirstName.Enabled = True
         txtCustomerLastName.Enabled = True
-        txtNoCustomer.Text = CStr(1)
+        txtNoCustomer.Text = "1"
         lstReserveStaff.Items.Clear()
         lstReserveRoom.Items.Clear()
         cldReserveDate.SelectedDate = Now
@@ -264,30 +264,30 @@ Public Class ReservepRoMiSe
     Private Sub LoadSpaRoomInList(ByVal selProductID As Integer)
         Dim dt As DataTable
         Dim reserveSQL As New clsReserveMySQL
-        Dim dr As ListItem
+        Dim insertItem As ListItem
 
         dt = reserveSQL.LoadRoomName(reserveCnn, selProductID)
         For i As Integer = 0 To dt.Rows.Count - 1
-            dr = New ListItem
+            insertItem = New ListItem
             If dt.Rows(i).Item("RoomCapacity") > 1 Then
-                dr.Text = dt.Rows(i).Item("RoomName") & " - " & dt.Rows(i).Item("SubRoomNumber")
+                insertItem.Text = dt.Rows(i).Item("RoomName") & " - " & dt.Rows(i).Item("SubRoomNumber")
             Else
-                dr.Text = dt.Rows(i).Item("RoomName")
+                insertItem.Text = dt.Rows(i).Item("RoomName")
             End If
-            dr.Value = dt.Rows(i).Item("SubRoomID")
+            insertItem.Value = dt.Rows(i).Item("SubRoomID")
         Next
     End Sub
 
     Private Sub LoadSpaStaffInList(ByVal selProductID As Integer)
         Dim dt As DataTable
         Dim reserveSQL As New clsReserveMySQL
-        Dim dr As ListItem
+        Dim insertItem As ListItem
 
         dt = reserveSQL.LoadStaffName(reserveCnn, selProductID)
         For i As Integer = 0 To dt.Rows.Count - 1
-            dr = New ListItem
-            dr.Text = dt.Rows(i).Item("StaffCode") & " " & dt.Rows(i).Item("StaffFirstName") & "  " & dt.Rows(i).Item("StaffLastName")
-            dr.Value = dt.Rows(i).Item("StaffID")
+            insertItem = New ListItem
+            insertItem.Text = dt.Rows(i).Item("StaffCode") & " " & dt.Rows(i).Item("StaffFirstName") & "  " & dt.Rows(i).Item("StaffLastName")
+            insertItem.Value = dt.Rows(i).Item("StaffID")
         Next
     End Sub
 
@@ -368,7 +368,7 @@ Public Class ReservepRoMiSe
         Dim reserveSQL As New clsReserveMySQL
         Dim i As Integer
         Dim dt As DataTable
-        Dim occupiedQueue As BitArray
+        Dim occupiedSlot As BitArray
         Dim validRoomSlot As Integer
 
         validRoomSlot = 0
@@ -377,8 +377,8 @@ Public Class ReservepRoMiSe
             If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
                 validRoomSlot = validRoomSlot + 1
             Else
-                occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
-                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
+                occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
+                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
                     validRoomSlot = validRoomSlot + 1
                 End If
             End If
@@ -396,7 +396,7 @@ Public Class ReservepRoMiSe
     ''' </summary>
     Private Sub LoadStaffAndRoomForSelection(ByVal selProductID As Integer, ByVal reserveDate As Date, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal durationTime As Integer, ByVal selShopID As Integer)
         Dim dt As DataTable
-        Dim occupiedQueue As BitArray
+        Dim occupiedSlot As BitArray
         Dim isAvailable As Boolean
         Dim reserveSQL As New clsReserveMySQL
         Dim insertItem As ListItem
@@ -412,8 +412,8 @@ Public Class ReservepRoMiSe
                 If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
                     isAvailable = True
                 Else
-                    occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
-                    If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
+                    occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
+                    If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
                         isAvailable = True
                     Else
                         isAvailable = False
@@ -438,8 +438,8 @@ Public Class ReservepRoMiSe
                 If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
                     isAvailable = True
                 Else
-                    occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
-                    If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
+                    occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
+                    If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
                         isAvailable = True
                     Else
                         isAvailable = False
@@ -475,7 +475,7 @@ Public Class ReservepRoMiSe
         Dim reserveSQL As New clsReserveMySQL
         Dim i As Integer
         Dim dt As DataTable
-        Dim occupiedQueue As BitArray
+        Dim occupiedSlot As BitArray
         Dim useQueue As Boolean
         Dim noOfAvailableStaff As Integer
 
@@ -486,8 +486,8 @@ Public Class ReservepRoMiSe
             If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
                 noOfAvailableStaff = noOfAvailableStaff + 1
             Else
-                occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
-                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
+                occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
+                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
                     noOfAvailableStaff = noOfAvailableStaff + 1
                 End If
             End If
@@ -507,10 +507,10 @@ Public Class ReservepRoMiSe
         Dim errorFound As Boolean
         Dim errorDescription As String
         Dim reserveSQL As New clsReserveMySQL
-        Dim reserveTime As Date
+        Dim openCloseTime As Date
         Dim dt As DataTable
-        Dim curHour As Integer
-        Dim curMinute As Integer
+        Dim openHour As Integer
+        Dim openMinute As Integer
         Dim endHour As Integer
         Dim endMinute As Integer
         Dim shopID As Integer
@@ -595,18 +595,18 @@ Public Class ReservepRoMiSe
         dt = reserveSQL.GetShopOpenCloseTime(reserveCnn, shopID)
         ' Opening defaults to 08:00 when not set.
         If Not IsDBNull(dt.Rows(0).Item("OpenHour")) Then
-            reserveTime = CDate(dt.Rows(0).Item("OpenHour"))
-            curHour = reserveTime.Hour
-            curMinute = reserveTime.Minute
+            openCloseTime = CDate(dt.Rows(0).Item("OpenHour"))
+            openHour = openCloseTime.Hour
+            openMinute = openCloseTime.Minute
         Else
-            curHour = 8
-            curMinute = 0
+            openHour = 8
+            openMinute = 0
         End If
 
         If Not IsDBNull(dt.Rows(0).Item("CloseHour")) Then
-            reserveTime = CDate(dt.Rows(0).Item("CloseHour"))
-            endHour = reserveTime.Hour
-            endMinute = reserveTime.Minute
+            openCloseTime = CDate(dt.Rows(0).Item("CloseHour"))
+            endHour = openCloseTime.Hour
+            endMinute = openCloseTime.Minute
         Else
             ' The default close of 02:00 makes the shop span midnight for the check below.
             endHour = 2
@@ -619,19 +619,19 @@ Public Class ReservepRoMiSe
         ' Accepts times from opening to closing, both ends included, also when closing is after
         ' midnight (close hour below open hour). Open 10:00, close 02:00: 23:30 and 01:45 pass,
         ' 02:15 and 09:00 fail. Open 09:00, close 21:00: 21:00 passes, 21:15 fails.
-        If curHour < inputHour Then
+        If openHour < inputHour Then
             If endHour > inputHour Then
                 inputTimeValid = True
             ElseIf endHour = inputHour And endMinute >= inputMinute Then
                 inputTimeValid = True
-            ElseIf curHour > endHour Then
+            ElseIf openHour > endHour Then
                 inputTimeValid = True
             Else
                 inputTimeValid = False
             End If
-        ElseIf inputHour = curHour And inputMinute >= curMinute Then
+        ElseIf inputHour = openHour And inputMinute >= openMinute Then
             inputTimeValid = True
-        ElseIf curHour >= endHour And curHour > inputHour Then
+        ElseIf openHour >= endHour And openHour > inputHour Then
             If endHour > inputHour Then
                 inputTimeValid = True
             ElseIf endHour = inputHour And endMinute >= inputMinute Then
@@ -682,7 +682,7 @@ Public Class ReservepRoMiSe
         Dim i As Integer
         Dim dt As DataTable
         Dim dt2 As DataTable
-        Dim occupiedQueue As BitArray
+        Dim occupiedSlot As BitArray
         Dim dr As DataRow
         Dim selectedRoom As String
 
@@ -712,25 +712,25 @@ Public Class ReservepRoMiSe
             If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
                 ' A sub room with no stored slot starts from the bitmap for "0", then gets the
                 ' span marked.
-                occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray("0", MinuteRangeInHour)
-                occupiedQueue = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
+                occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray("0", MinuteRangeInHour)
+                occupiedSlot = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
                 dr = dt2.NewRow
                 dr("RoomID") = dt.Rows(i).Item("RoomID")
                 dr("SubRoomID") = dt.Rows(i).Item("SubRoomID")
                 dr("HasTimeSlot") = 0
-                dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedQueue)
+                dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedSlot)
                 dt2.Rows.Add(dr)
             Else
-                occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
+                occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
                 ' An occupied sub room is kept only if the whole span is free. Its new bitmap is
                 ' the old one with the span marked.
-                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
-                    occupiedQueue = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
+                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
+                    occupiedSlot = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
                     dr = dt2.NewRow
                     dr("RoomID") = dt.Rows(i).Item("RoomID")
                     dr("SubRoomID") = dt.Rows(i).Item("SubRoomID")
                     dr("HasTimeSlot") = 1
-                    dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedQueue)
+                    dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedSlot)
                     dt2.Rows.Add(dr)
                 End If
             End If
@@ -751,7 +751,7 @@ Public Class ReservepRoMiSe
         Dim i As Integer
         Dim dt As DataTable
         Dim dt2 As DataTable
-        Dim occupiedQueue As BitArray
+        Dim occupiedSlot As BitArray
         Dim dr As DataRow
         Dim selectedStaff As String
         Dim useQueue As Boolean
@@ -779,21 +779,21 @@ Public Class ReservepRoMiSe
         dt = reserveSQL.GetStaffTimeSlot(reserveCnn, productID, reserveDate, useQueue, selectedStaff, objTrans)
         For i = 0 To dt.Rows.Count - 1
             If IsDBNull(dt.Rows(i).Item("TimeSlot")) Then
-                occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray("0", MinuteRangeInHour)
-                occupiedQueue = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
+                occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray("0", MinuteRangeInHour)
+                occupiedSlot = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
                 dr = dt2.NewRow
                 dr("StaffID") = dt.Rows(i).Item("StaffID")
                 dr("HasTimeSlot") = 0
-                dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedQueue)
+                dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedSlot)
                 dt2.Rows.Add(dr)
             Else
-                occupiedQueue = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
-                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
-                    occupiedQueue = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedQueue, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
+                occupiedSlot = ConvertHexToBinary.ConvertTimeSlotToBitArray(dt.Rows(i).Item("TimeSlot"), MinuteRangeInHour)
+                If ConvertHexToBinary.CompareTimeSlotForAvailability(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange) = True Then
+                    occupiedSlot = ConvertHexToBinary.SetOccupiedTimeSlot(occupiedSlot, reserveHour, reserveMinute, durationTime, MinuteRangeInHour, NumberMinutePerRange)
                     dr = dt2.NewRow
                     dr("StaffID") = dt.Rows(i).Item("StaffID")
                     dr("HasTimeSlot") = 1
-                    dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedQueue)
+                    dr("NewTimeSlot") = ConvertHexToBinary.ConvertBitArrayToTimeSlot(occupiedSlot)
                     dt2.Rows.Add(dr)
                 End If
             End If
@@ -849,11 +849,11 @@ Public Class ReservepRoMiSe
         reserveMinute = CInt(cboReserveMinute.Items(cboReserveMinute.SelectedIndex).Text)
         durationTime = CInt(txtProductDurationTime.Text)
 
-        Dim newDuration As Date
+        Dim reserveStartTime As Date
         ' Start of the booking. For example, 14:45 with a 90-minute service ends at 16:15.
-        newDuration = New Date(reserveDate.Year, reserveDate.Month, reserveDate.Day, reserveHour, reserveMinute, 0)
-        reserveEndTime = newDuration.AddMinutes(durationTime)
-        newStartReserveDateTime = UtilModule.FormatDateTime(newDuration)
+        reserveStartTime = New Date(reserveDate.Year, reserveDate.Month, reserveDate.Day, reserveHour, reserveMinute, 0)
+        reserveEndTime = reserveStartTime.AddMinutes(durationTime)
+        newStartReserveDateTime = UtilModule.FormatDateTime(reserveStartTime)
 
         dt = reserveSQL.GetProductPrice(reserveCnn, productID)
         ' No price row gives 0, and a single row is used as is. With several rows, the row with
@@ -934,7 +934,7 @@ Public Class ReservepRoMiSe
                 reserveSQL.AddNewOrderDetail(reserveCnn, newTrans, newOrderID, newTransactionID, ReserveComputerID, productID, 1, productPrice, productPrice, 0, dt.Rows(0).Item("DiscountAllow"), "", dt.Rows(0).Item("VATType"), 0, 0, availableStaff.Rows(i).Item("StaffID"), availableSubRoom.Rows(i).Item("SubRoomID"), newStartReserveDateTime, durationTime, 3, 6, dt.Rows(0).Item("HasServiceCharge"))
                 reserveSQL.InsertReserveLink(reserveCnn, newTrans, reservationLinkID, newTransactionID, ReserveComputerID)
 
-                reserveSQL.InsertNewSlotDetail(reserveCnn, newTrans, newTransactionID, ReserveComputerID, newOrderID, availableStaff.Rows(i).Item("StaffID"), availableSubRoom.Rows(i).Item("SubRoomID"), productID, newDate, startTimeSlot, endTimeSlot, Trim(txtCustomerFirstName.Text), Trim(txtCustomerLastName.Text), memberID, 3, UtilModule.FormatDateTime(newDuration), UtilModule.FormatDateTime(reserveEndTime))
+                reserveSQL.InsertNewSlotDetail(reserveCnn, newTrans, newTransactionID, ReserveComputerID, newOrderID, availableStaff.Rows(i).Item("StaffID"), availableSubRoom.Rows(i).Item("SubRoomID"), productID, newDate, startTimeSlot, endTimeSlot, Trim(txtCustomerFirstName.Text), Trim(txtCustomerLastName.Text), memberID, 3, UtilModule.FormatDateTime(reserveStartTime), UtilModule.FormatDateTime(reserveEndTime))
 
             Next
             ' Runs once after the loop, with the full party size.
