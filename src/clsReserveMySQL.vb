@@ -300,40 +300,39 @@ Public Class clsReserveMySQL
         Dim i As Integer
         Dim nextIndex As Integer
         Dim existSlot As String
-        Dim startI As Integer
-        Dim dataTbl1 As DataTable
+        Dim nextExistSlot As Integer
+        Dim dataTbl As DataTable
 
-        Dim strSQL1 As String = " Select ProductID, ReserveDate, SlotNumber From ReserveProductTimeSlot Where ReserveDate = " & reserveDate & _
+        Dim strSQL As String = " Select ProductID, ReserveDate, SlotNumber From ReserveProductTimeSlot Where ReserveDate = " & reserveDate & _
                                 " AND ProductID = " & productID & _
                                 " AND  SlotNumber >= " & startTimeslot & _
                                 " AND SlotNumber <= " & endTimeSlot & _
                                 " Order by SlotNumber "
 
-        dataTbl1 = DBUtil.List(strSQL1, objCnn, objTrans)
+        dataTbl = DBUtil.List(strSQL, objCnn, objTrans)
 
-        If dataTbl1.Rows.Count > 0 Then
+        If dataTbl.Rows.Count > 0 Then
             nextIndex = 0
-            startI = dataTbl1.Rows(nextIndex)("SlotNumber")
+            nextExistSlot = dataTbl.Rows(nextIndex)("SlotNumber")
         Else
-            startI = -1
+            nextExistSlot = -1
         End If
 
-        ' Merge walk over the sorted existing slot numbers: startI holds the next existing slot.
-        ' Once the rows run out, startI keeps the last value, which is below every later i, so
-        ' nothing else matches.
+        ' Merge walk over the sorted existing slot numbers. Once the rows run out, nextExistSlot
+        ' keeps the last value, which is below every later i, so nothing else matches.
         For i = startTimeslot To endTimeSlot - 1
-            If startI = i Then
+            If nextExistSlot = i Then
                 ' Existing slots are only collected here and updated in one statement after the
                 ' loop.
                 existSlot = existSlot & i & ", "
                 nextIndex = nextIndex + 1
-                If nextIndex < dataTbl1.Rows.Count Then
-                    startI = dataTbl1.Rows(nextIndex)("SlotNumber")
+                If nextIndex < dataTbl.Rows.Count Then
+                    nextExistSlot = dataTbl.Rows(nextIndex)("SlotNumber")
                 End If
             Else
-                strSQL1 = "Insert INTO ReserveProductTimeSlot(ProductID, ReserveDate, SlotNumber, NoOrder) " & _
+                strSQL = "Insert INTO ReserveProductTimeSlot(ProductID, ReserveDate, SlotNumber, NoOrder) " & _
                             " VALUES(" & productID & "," & reserveDate & "," & i & "," & noOrder & " )"
-                DBUtil.sqlExecute(strSQL1, objCnn, objTrans)
+                DBUtil.sqlExecute(strSQL, objCnn, objTrans)
             End If
         Next
 
@@ -341,12 +340,12 @@ Public Class clsReserveMySQL
             ' Drops the trailing ", " and wraps the list, e.g. "5, 6, " becomes "(5, 6)".
             existSlot = "(" & Mid(existSlot, 1, Len(existSlot) - 2) & ")"
 
-            strSQL1 = " Update ReserveProductTimeSlot Set NoOrder = NoOrder + " & noOrder & _
+            strSQL = " Update ReserveProductTimeSlot Set NoOrder = NoOrder + " & noOrder & _
                         " Where ReserveDate = " & reserveDate & _
                         " AND ProductID = " & productID & _
                         " AND SlotNumber IN " & existSlot
 
-            DBUtil.sqlExecute(strSQL1, objCnn, objTrans)
+            DBUtil.sqlExecute(strSQL, objCnn, objTrans)
         End If
 
     End Function
@@ -405,10 +404,7 @@ Public Class clsReserveMySQL
     ''' next one is 42.
     ''' </summary>
     Public Function InsertReserveReference(ByVal objCnn As OdbcConnection, ByVal objTrans As OdbcTransaction, ByVal reserveID As Integer, ByVal reserveDate As Date) As String
-        Dim provider As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
-        ' Formatting with the invariant culture gives the Gregorian year, so a current culture
-        ' with another calendar cannot change the stored ReferenceYear.
-        Dim reserveYear As Integer = CInt(reserveDate.ToString("yyyy", provider))
+        Dim reserveYear As Integer = reserveDate.Year
         Dim strSQL As String = "Select Max(ReferenceID) + 1 as NewReferenceID, Count(*) as NumRow From ReserveDetail " & _
                                 "Where ReferenceYear = " & reserveYear & _
                                 " AND ReferenceMonth = " & reserveDate.Month
@@ -427,10 +423,7 @@ Public Class clsReserveMySQL
 
         DBUtil.sqlExecute(strSQL, objCnn, objTrans)
 
-        ' The integer is converted to text here because GetReserveReference takes the number as a
-        ' string.
-        Dim referenceNo As String = referID
-        Return GetReserveReference(reserveYear, reserveDate.Month, referenceNo)
+        Return GetReserveReference(reserveYear, reserveDate.Month, referID)
     End Function
 
     ''' <summary>
@@ -569,7 +562,6 @@ Public Class clsReserveMySQL
                                                 ByVal startTime As String, ByVal endTime As String) As Integer
 
         Dim onStrSQL As String
-        Dim onDateTime As New POSMySQL.GlobalFunctions.MyDateTime()
         onStrSQL = "Insert INTO SlotDetailFront(TransactionID, ComputerID, OrderDetailID, OrderDate, StartSlot, " & _
                                                         "EndSlot,  ProductID, SubRoomID, StaffID, " & _
                                                         "CustomerFirstName, CustomerLastName, MemberID, TransactionStatus, " & _
