@@ -17,7 +17,7 @@ Module UtilModule
         Dim strMonth, strResult As String
         strMonth = CType(intMonth, String)
         ' Months 1 to 9 get a leading zero.
-        If Len(strMonth) = 1 Then strMonth = "0" & CType(intMonth, String)
+        If Len(strMonth) = 1 Then strMonth = "0" & strMonth
         strResult = strNumber
         ' Pads to at least four digits, so "7" becomes "0007" and "" becomes "0000". Numbers of
         ' four or more digits are kept whole.
