@@ -9,9 +9,9 @@ Module ConvertHexToBinary
         ' "/" gives a Double that is rounded into the Integer, halves to even. With 6 ranges of 10
         ' minutes, 9:30 gives 54 + 3 = 57, and 60 minutes stops before 63. A partial last range
         ' counts whole, so 45 minutes stops before 62.
-        timeSlot = reserveHour * rangePerHour + reserveMinute / noMinutePerRange
+        timeSlot = GetTimePositionInBitArray(reserveHour, reserveMinute, rangePerHour, noMinutePerRange)
         ' Positions past the last range of the day wrap round to its start through Mod.
-        lastTimePosition = timeSlot + Math.Ceiling(durationTime / noMinutePerRange)
+        lastTimePosition = timeSlot + GetNoOfBitInBitArray(durationTime, noMinutePerRange)
         'Number of time range perDay * 6 range per hour
         rangePerDay = 24 * rangePerHour
         isOccupied = False
@@ -36,8 +36,8 @@ Module ConvertHexToBinary
     ''' </summary>
     Public Function SetOccupiedTimeSlot(ByVal bitSlot As BitArray, ByVal reserveHour As Integer, ByVal reserveMinute As Integer, ByVal durationTime As Integer, ByVal rangePerHour As Integer, ByVal noMinutePerRange As Integer) As BitArray
         Dim timeSlot, rangePerDay, lastTimePosition, timePosition As Integer
-        timeSlot = reserveHour * rangePerHour + reserveMinute / noMinutePerRange
-        lastTimePosition = timeSlot + Math.Ceiling(durationTime / noMinutePerRange)
+        timeSlot = GetTimePositionInBitArray(reserveHour, reserveMinute, rangePerHour, noMinutePerRange)
+        lastTimePosition = timeSlot + GetNoOfBitInBitArray(durationTime, noMinutePerRange)
         'Number of time range perDay * 6 range per hour
         rangePerDay = 24 * rangePerHour
         'Check on each time range inside our reserve
